@@ -27,16 +27,19 @@ Public Class mVector
         Dim revpc(lenp) As Byte
         ' A Get of 1 becomes 2 (enemy) in pc and a Get of 0 becomes 1 (own), so linkInfs(0) is the
         ' view of the side for which Get returns 0. revpc swaps the two, and any other Get value
-        ' counts as empty.
+        ' counts as empty. pipecount counts each side's stones on the line as it is read.
+        pipecount(0) = 0 : pipecount(1) = 0
         For i As Integer = 0 To lenp
 
             ' Player 1: X; Player 2: O
             If ucpc.Get(ps(i)) = 1 Then
                 pc(i) = 2
                 revpc(i) = 1
+                pipecount(1) += 1
             ElseIf ucpc.Get(ps(i)) = 0 Then
                 pc(i) = 1
                 revpc(i) = 2
+                pipecount(0) += 1
             Else
                 pc(i) = 0
                 revpc(i) = 0
@@ -340,7 +343,7 @@ Public Class mVector
                 ret.cqp(0) = shiftedby
                 ret.cqp(1) = shiftedby + 3
                 ret.cqp(2) = shiftedby + 4
-                ret.cqpend = 3
+                ret.cqpend = 2
                 Return ret
             End If
             compret = CompareArray(inf, infstart, infend, ml22b, shiftedby)
