@@ -611,14 +611,14 @@ Public Class mVectors
         End If
 
         ' These are the forbidden shapes for a restricted player: an overline, or two or more
-        ' lines holding a live three, a live four or a dead four.
+        ' lines holding a live three, or two or more holding a four, live or dead.
         If RestrictedMove = player Then
             ' A five alongside the overline keeps the move legal here, and the five test below
             ' then returns 10000.
             If l60xp.Count > 0 AndAlso l50xp.Count = 0 Then Return -10000
             If l32xp.Count > 1 Then Return -10000
             If l42xp.Count > 1 Then Return -10000
-            If l41xp.Count > 1 Then Return -10000
+            If l41xp.Count + l42xp.Count > 1 Then Return -10000
         End If
         If l50xp.Count > 0 Then Return 10000 ' Max value
 
@@ -631,7 +631,7 @@ Public Class mVectors
             If l60op.Count > 0 AndAlso l50op.Count = 0 Then Return 10000
             If l32op.Count > 1 Then Return 10000
             If l42op.Count > 1 Then Return 10000
-            If l41op.Count > 1 Then Return 10000
+            If l41op.Count + l42op.Count > 1 Then Return 10000
         End If
 
         ' Opponent threats are tested before the player's own, so any of them returns -3000 even

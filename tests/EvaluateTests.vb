@@ -35,6 +35,11 @@ Public Class EvaluateTests
         Place("xxxx", "x", "x", "x")
         Assert.Equal(-10000, vectors.Evaluate(board, 0, 0))
         Assert.Equal(10000, vectors.Evaluate(board, 1, 0))
+        ' A live four with a dead four is a double four too
+        board = New mBitBoard : vectors = New mVectors
+        Place(".xxxx", ".x", ".x", ".x")
+        Assert.Equal(-10000, vectors.Evaluate(board, 0, 0))
+        Assert.Equal(10000, vectors.Evaluate(board, 1, 0))
     End Sub
 
     <Fact>
