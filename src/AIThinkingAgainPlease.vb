@@ -71,7 +71,6 @@ Public Class mVector
                                          ByRef count As Integer) As Boolean
         Dim shift As Integer = infend - infstart + 1 - l.Length
         If shift < 0 Then Return False
-        Dim llen As Integer = l.Length
         Dim bret As Boolean
         For i As Integer = 0 To shift
             bret = True
